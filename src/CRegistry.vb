@@ -70,7 +70,7 @@ Public Class CRegistry
     End Function
 
     '=============================================================================================================================================================================================================
-    Private Declare Function RegQueryValueEx Lib "Coredll" Alias "RegQueryValueExW" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal lpReserved As Integer, ByRef lpType As Integer, ByRef lpData As Byte, ByRef lpcbData As Integer) As Integer
+    Private Declare Function RegQueryValueEx Lib "Coredll" Alias "RegQueryValueExW" (ByVal hKey As Integer, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpValueName As String, ByVal lpReserved As Integer, ByRef lpType As Integer, ByRef lpData As Byte, ByRef lpcbData As Integer) As Integer
     Public Function RegQueryValueEx(ByVal lpValueName As String, ByRef lpType As Integer, ByRef lpData As String) As Integer
         If IsNothing(m_hResultKey) Then Return -1 : Exit Function
 
@@ -106,7 +106,7 @@ Public Class CRegistry
     End Function
 
     '=============================================================================================================================================================================================================
-    Private Declare Function RegSetValueEx Lib "Coredll" Alias "RegSetValueExW" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal Reserved As Integer, ByVal dwType As Integer, ByVal lpData As String, ByVal cbData As Integer) As Integer
+    Private Declare Function RegSetValueEx Lib "Coredll" Alias "RegSetValueExW" (ByVal hKey As Integer, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpValueName As String, ByVal Reserved As Integer, ByVal dwType As Integer, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpData As String, ByVal cbData As Integer) As Integer
     Public Function RegSetValueEx(ByVal lpValueName As String, ByVal dwType As Integer, ByVal lpData As String) As Integer
         If IsNothing(m_hResultKey) Then Return -1 : Exit Function
 
@@ -118,7 +118,7 @@ Public Class CRegistry
     End Function
 
     '=============================================================================================================================================================================================================
-    Private Declare Function RegDeleteKey Lib "Coredll" Alias "RegDeleteKeyW" (ByVal hKey As Integer, ByVal lpSubKey As String) As Integer
+    Private Declare Function RegDeleteKey Lib "Coredll" Alias "RegDeleteKeyW" (ByVal hKey As Integer, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpSubKey As String) As Integer
     Public Function RegDeleteKey(ByVal lpSubKey As String) As Integer
         If IsNothing(m_hResultKey) Then Return -1 : Exit Function
 
@@ -127,7 +127,7 @@ Public Class CRegistry
     End Function
 
     '=============================================================================================================================================================================================================
-    Private Declare Function RegCreateKeyEx Lib "Coredll" Alias "RegCreateKeyExW" (ByVal hKey As Integer, ByVal lpSubKey As String, ByVal Reserved As Integer, ByVal lpClass As String, ByVal dwOptions As Integer, ByVal samDesired As Integer, ByVal lpSecurityAttributes As Integer, ByRef phkResult As Integer, ByRef lpdwDisposition As Integer) As Integer
+    Private Declare Function RegCreateKeyEx Lib "Coredll" Alias "RegCreateKeyExW" (ByVal hKey As Integer, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpSubKey As String, ByVal Reserved As Integer, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpClass As String, ByVal dwOptions As Integer, ByVal samDesired As Integer, ByVal lpSecurityAttributes As Integer, ByRef phkResult As Integer, ByRef lpdwDisposition As Integer) As Integer
     Public Function RegCreateKeyEx(ByVal hKey As Integer, ByVal lpSubKey As String, ByVal lpClass As String, ByVal dwOptions As Integer, ByVal samDesired As Integer, ByVal lpSecurityAttributes As Integer, ByRef lpdwDisposition As Integer) As Integer
         ' The opened handle is kept in m_hResultKey. A second call replaces it without closing the
         ' first one, so call RegCloseKey before opening another key.

@@ -44,7 +44,7 @@ Public Class FrmSetting
             '-------------------------------------'
             '　パスワードをレジストリに保存   　'
             '-------------------------------------'
-            iRet = .RegSetValueEx("{14237EB1-DA2B-413F-BD5E-DBD006F7CFD2}", cReg.REG_SZ, Me.TxtPasswd.Text)
+            iRet = .RegSetValueEx("{14237EB1-DA2B-413F-BD5E-DBD006F7CFD2}", CRegistry.REGTYPE.REG_SZ, Me.TxtPasswd.Text)
             If iRet <> 0 Then
                 MessageBox.Show("ﾚｼﾞｽﾄﾘ保存ｴﾗｰ", "ｴﾗｰ", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                 cReg = Nothing
@@ -104,7 +104,7 @@ Public Class FrmSetting
                 '-------------------------------------'
                 '　データベース保存場所をレジストリに保存   　'
                 '-------------------------------------'
-                iRet = .RegSetValueEx("{EE71AB83-6559-4502-A4D5-7B959BF9C9F7}", cReg.REG_SZ, stPath)
+                iRet = .RegSetValueEx("{EE71AB83-6559-4502-A4D5-7B959BF9C9F7}", CRegistry.REGTYPE.REG_SZ, stPath)
                 If iRet <> 0 Then
                     MessageBox.Show("ﾚｼﾞｽﾄﾘ保存ｴﾗｰ", "ｴﾗｰ", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                     cReg = Nothing
@@ -159,7 +159,7 @@ Public Class FrmSetting
             '-------------------------------------'
             '　抽出レコード件数をレジストリに保存　　'
             '-------------------------------------'
-            iRet = .RegSetValueEx("{84EF5878-3D8E-4bd6-9837-C7CCE7FA9C24}", .REG_SZ, Me.CmbRecNum.Text)
+            iRet = .RegSetValueEx("{84EF5878-3D8E-4bd6-9837-C7CCE7FA9C24}", CRegistry.REGTYPE.REG_SZ, Me.CmbRecNum.Text)
             If iRet <> 0 Then
                 MessageBox.Show("ﾚｼﾞｽﾄﾘ保存ｴﾗｰ", "ｴﾗｰ", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                 cReg = Nothing

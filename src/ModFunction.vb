@@ -35,10 +35,9 @@ Module ModFunction
     Public Function AppPath() As String
         Dim asaName As System.Reflection.AssemblyName
         asaName = System.Reflection.Assembly.GetExecutingAssembly().GetName()
-        ' Assumes CodeBase ends in a backslash, Name, and a four-character extension. With
-        ' \Apps\EzDB.exe and Name EzDB, 9 characters are cut, giving \Apps with no trailing
-        ' backslash.
-        AppPath = asaName.CodeBase.Substring(0, asaName.CodeBase.Length - (asaName.Name.Length + 5))
+        ' CodeBase is a URI (file:///Apps/EzDB.exe); the folder of its local path is /Apps, with
+        ' no trailing separator.
+        AppPath = System.IO.Path.GetDirectoryName(New Uri(asaName.CodeBase).LocalPath)
     End Function
 
     '-------------------------'

@@ -33,12 +33,16 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub FrmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        TabCtl.Location = New Point(0, 0)
+        ' The tabs fill the client area below the toolbar.
+        TabCtl.Dock = DockStyle.Fill
         LstViwTable.Location = New Point(0, 0)
         LstViwField.Location = New Point(0, 0)
         CmbItm.Location = New Point(0, 0)
         DGrid.Location = New Point(0, CmbItm.Height)
         InputPanel_EnabledChanged(sender, e)
+        ' The designer's SelectedIndex raises no SelectedIndexChanged here, so the table tab's
+        ' menus are built now.
+        TabCtl_SelectedIndexChanged(sender, e)
 
         ' Nothing is focused yet at load, so this starts with only the table tab shown.
         LstViwTable_SelectedIndexChanged(sender, e)
@@ -1081,8 +1085,8 @@ Partial Public Class FrmMain
             LstViwField.Items.Add(OnLstVie)
             OnLstVie = Nothing
         Next
-        LstViwField.Columns.Add("ﾌｨｰﾙﾄﾞ名", (LstViwField.Width / 3) * 2, HorizontalAlignment.Left)
-        LstViwField.Columns.Add("ﾌｨｰﾙﾄﾞ型", (LstViwField.Width / 3) * 2, HorizontalAlignment.Left)
+        LstViwField.Columns.Add("ﾌｨｰﾙﾄﾞ名", CInt((LstViwField.Width / 3) * 2), HorizontalAlignment.Left)
+        LstViwField.Columns.Add("ﾌｨｰﾙﾄﾞ型", CInt((LstViwField.Width / 3) * 2), HorizontalAlignment.Left)
 
     End Sub
 
