@@ -140,9 +140,10 @@ Public Class ClsCsvIO
 
 		' A byte order mark, if present, takes the place of Shift-JIS.
 		srCsvIn = New StreamReader(stFilePaht, Encoding.GetEncoding("shift-jis"), True)
-		' Mid is 1-based and LastIndexOf is 0-based, hence +2. "\Temp\data.csv" gives "data.csv",
-		' then "data". The name must contain a dot, or Mid gets a length of -1 and throws.
-		stTableName = Mid(stFilePaht, stFilePaht.LastIndexOf("\") + 2)
+		' Mid is 1-based and LastIndexOfAny is 0-based, hence +2. "\Temp\data.csv" or
+		' "/tmp/data.csv" gives "data.csv", then "data". The name must contain a dot, or Mid gets a
+		' length of -1 and throws.
+		stTableName = Mid(stFilePaht, stFilePaht.LastIndexOfAny("\/".ToCharArray) + 2)
 		stTableName = Mid(stTableName, 1, stTableName.LastIndexOf("."))
 		' The header row supplies the display names of the columns.
 		stHeader = GetCsvConv(srCsvIn.ReadLine)
@@ -233,7 +234,7 @@ Public Class ClsCsvIO
 		srCsvOut.Close()
 
 		' stSql now only holds the file name without folder and extension, for the message.
-		stSql = Mid(stFilePaht, stFilePaht.LastIndexOf("\") + 2)
+		stSql = Mid(stFilePaht, stFilePaht.LastIndexOfAny("\/".ToCharArray) + 2)
 		stSql = Mid(stSql, 1, stSql.LastIndexOf("."))
 		MessageBox.Show("[" & stSql & "]ﾌｧｲﾙを作成しました。")
 	End Sub

@@ -89,7 +89,7 @@ Public Class FrmSetting
             '-------------------------------------'
             '　データベース保存場所をレジストリに保存    　'
             '-------------------------------------'
-            stPath = Me.SaveDlg.FileName.Substring(0, Me.SaveDlg.FileName.LastIndexOf("\") + 1)
+            stPath = Me.SaveDlg.FileName.Substring(0, Me.SaveDlg.FileName.LastIndexOfAny("\/".ToCharArray) + 1)
             cReg = New CRegistry
             With cReg
                 '---------------------'

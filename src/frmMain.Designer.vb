@@ -204,7 +204,7 @@ Partial Public Class FrmMain
         '
         'BtnWhere
         '
-        Me.BtnWhere.Font = New System.Drawing.Font("MS UI Gothic", 8.25!, System.Drawing.FontStyle.Regular)
+        Me.BtnWhere.Font = New System.Drawing.Font("MS UI Gothic", 7.0!, System.Drawing.FontStyle.Regular)
         Me.BtnWhere.Location = New System.Drawing.Point(192, 0)
         Me.BtnWhere.Size = New System.Drawing.Size(30, 20)
         Me.BtnWhere.Text = "OK"
@@ -244,6 +244,7 @@ Partial Public Class FrmMain
         '
         Me.DGrid.Location = New System.Drawing.Point(24, 24)
         Me.DGrid.Size = New System.Drawing.Size(176, 144)
+        Me.DGrid.AllowSorting = False
         Me.DGrid.Text = "DGrid"
         '
         'ToolBar

@@ -35,6 +35,9 @@ Partial Public Class FrmMain
     Private Sub FrmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The tabs fill the client area below the toolbar.
         TabCtl.Dock = DockStyle.Fill
+        ' Mono's toolbar takes the focus when clicked and the device's does not; its buttons act on
+        ' the focused box.
+        GetType(Control).GetMethod("SetStyle", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ToolBar, New Object() {ControlStyles.Selectable, False})
         LstViwTable.Location = New Point(0, 0)
         LstViwField.Location = New Point(0, 0)
         CmbItm.Location = New Point(0, 0)
@@ -320,8 +323,9 @@ Partial Public Class FrmMain
 
             Case "ｴｸｽﾎﾟｰﾄ"
                 SaveDlg.Filter = "TXTﾌｧｲﾙ|*.txt|CSVﾌｧｲﾙ|*.csv"
-                ' The save dialog starts in \My Documents with the table name as the file name.
-                SaveDlg.FileName = "\My Documents\" + m_stSelectTable
+                ' The save dialog starts in the documents folder (\My Documents on the device) with the
+                ' table name as the file name.
+                SaveDlg.FileName = Environment.GetFolderPath(Environment.SpecialFolder.Personal) & System.IO.Path.DirectorySeparatorChar & m_stSelectTable
                 If SaveDlg.ShowDialog = DialogResult.OK Then
                     Cursor.Current = Cursors.WaitCursor
                     stFieldDisp = m_tTblInf.stFieldDisp.Split(",")
@@ -732,7 +736,9 @@ Partial Public Class FrmMain
     ''' moves.
     ''' </summary>
     Private Sub DGrid_CurrentCellChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DGrid.CurrentCellChanged
-        If DGrid.Enabled = False Then
+        ' Mono's grid also moves the current cell while ClsData filters the view by row state; that
+        ' move is not a cell the user picked.
+        If DGrid.Enabled = False Or m_DataView.RowStateFilter <> DataViewRowState.CurrentRows Then
             Exit Sub
         End If
 
@@ -814,6 +820,8 @@ Partial Public Class FrmMain
     ''' </summary>
     Private Sub DGrid_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles DGrid.GotFocus
         Timer.Enabled = False
+        ' A click on Mono's append row starts a row there; it is kept as a new row, as 行作成 does.
+        DGrid.BindingContext(DGrid.DataSource).EndCurrentEdit()
         TxtWide.SelectAll()
         TxtWide.Focus()
     End Sub
@@ -1178,6 +1186,8 @@ Partial Public Class FrmMain
             myCol(i).HeaderText = stDispField(i)
             myCol(i).NullText = Nothing
             myCol(i).Width = CInt(stWideField(i))
+            ' Typing goes through TxtWide, as on the device: Mono's grid would edit in the cell.
+            myCol(i).TextBox.Enabled = False
             Tbs.GridColumnStyles.Add(myCol(i))
         Next
         DGrid.TableStyles.Add(Tbs)
@@ -1380,6 +1390,8 @@ Partial Public Class FrmMain
         Tbl = CDat.GetTableInfo(dt.TableName)
         Tbl.stFieldWidth = stWrk.Substring(1)
         CDat.SetTableInfo(Tbl)
+        ' The grid is built from m_tTblInf, so it takes the stored widths too.
+        m_tTblInf.stFieldWidth = Tbl.stFieldWidth
 
     End Sub
 
