@@ -1293,6 +1293,8 @@ Partial Public Class FrmMain
                 If DataCheck(m_CurCell.ColumnNumber, TxtWide.Text) = True Then
                     DGrid.Enabled = False
                     DGrid(m_CurCell.RowNumber, m_CurCell.ColumnNumber) = TxtWide.Text
+                    ' Mono's grid leaves the row in edit after the write; ending it makes the change count.
+                    m_DataView(m_CurCell.RowNumber).EndEdit()
                     DGrid.CurrentCell = Ctl
                     DGrid.Enabled = True
                 Else
