@@ -1,0 +1,183 @@
+Public Class DataTests
+    Inherits TestBase
+
+    ' The program on the data tab of table Stock (three text fields and the numeric Price), whose
+    ' rows are given as "ID,ﾌｨｰﾙﾄﾞ1,Price".
+    Private Function OnDataTab(ByVal ParamArray stRows() As String) As FrmMain
+        Dim Frm As FrmMain = StartMain()
+        CDat.CreateTable("Stock")
+        CDat.CreateField("Stock", "Price", ClsData.FIELDTYPE.NUMERIC_TYPE)
+        Dim Inf As ClsData.TTableInfo = CDat.GetTableInfo("Stock")
+        Dim stFld() As String = Inf.stFieldEntity.Split(","c)
+        For Each stRow As String In stRows
+            Dim stVal() As String = stRow.Split(","c)
+            Rows("INSERT INTO " & Inf.stTableEntity & "(ID," & stFld(0) & "," & stFld(3) & ") VALUES(" & stVal(0) & ",'" & stVal(1) & "'," & stVal(2) & ")")
+        Next
+        CallPrivate(Frm, "CreateTableListView")
+        SelectItem(Frm.LstViwTable, "Stock")
+        Frm.TabCtl.SelectedIndex = 2
+        Application.DoEvents()
+        Return Frm
+    End Function
+
+    Private Shared Function Grid(ByVal Frm As FrmMain) As String()
+        Return CType(Frm.DGrid.DataSource, DataTable).DefaultView.Cast(Of DataRowView).Select(Function(Row) String.Join("|", Row(0), Row(1), Row(4))).ToArray
+    End Function
+
+    Private Shared Function Stored() As List(Of String)
+        Dim Inf As ClsData.TTableInfo = CDat.GetTableInfo("Stock")
+        Dim stFld() As String = Inf.stFieldEntity.Split(","c)
+        Return Rows("SELECT ID," & stFld(0) & "," & stFld(3) & " FROM " & Inf.stTableEntity & " ORDER BY ID")
+    End Function
+
+    ' Picks a cell, as a tap on the grid does, then types into the edit box and presses Enter.
+    Private Shared Sub Type(ByVal Frm As FrmMain, ByVal iRow As Integer, ByVal iCol As Integer, ByVal stText As String)
+        Frm.DGrid.CurrentCell = New DataGridCell(iRow, iCol)
+        Frm.TxtWide.Text = stText
+        CallPrivate(Frm, "TxtWide_KeyPress", Frm.TxtWide, New KeyPressEventArgs(ChrW(13)))
+    End Sub
+
+    <Test> Public Sub DataTabShowsTheRowsByIdWithStoredWidths()
+        StartMain()
+        CDat.CreateTable("Stock")
+        Dim Inf As ClsData.TTableInfo = CDat.GetTableInfo("Stock")
+        Inf.stFieldWidth = "70,40,30"
+        CDat.SetTableInfo(Inf)
+        Dim Frm As FrmMain = OnDataTabOf(Inf, "3,c", "1,a", "2,b")
+        Assert.That(CType(Frm.DGrid.DataSource, DataTable).DefaultView.Cast(Of DataRowView).Select(Function(Row) Row(0) & Row(1)), [Is].EqualTo({"1a", "2b", "3c"}))
+        Dim Cols As GridColumnStylesCollection = Frm.DGrid.TableStyles(0).GridColumnStyles
+        Assert.That({Cols(1).Width, Cols(2).Width, Cols(3).Width}, [Is].EqualTo({70, 40, 30}))
+        Assert.That(Frm.TxtWide.Top, [Is].GreaterThanOrEqualTo(Frm.DGrid.Bottom))
+        Assert.That(Frm.TxtWide.Bottom, [Is].LessThanOrEqualTo(Frm.TabData.ClientSize.Height))
+    End Sub
+
+    Private Function OnDataTabOf(ByVal Inf As ClsData.TTableInfo, ByVal ParamArray stRows() As String) As FrmMain
+        For Each stRow As String In stRows
+            Rows("INSERT INTO " & Inf.stTableEntity & "(ID," & Inf.stFieldEntity.Split(","c)(0) & ") VALUES(" & stRow.Split(","c)(0) & ",'" & stRow.Split(","c)(1) & "')")
+        Next
+        Dim Frm As FrmMain = StartMain()
+        SelectItem(Frm.LstViwTable, "Stock")
+        Frm.TabCtl.SelectedIndex = 2
+        Application.DoEvents()
+        Return Frm
+    End Function
+
+    <Test> Public Sub EditedRowsAreSavedWithNewIds()
+        Dim Frm As FrmMain = OnDataTab("1,a,10", "5,b,20")
+        Type(Frm, 0, 1, "A")
+        ClickMenu(Frm.MnuCommand, "行作成")
+        Type(Frm, 2, 1, "new1")
+        ClickMenu(Frm.MnuCommand, "行作成")
+        Type(Frm, 3, 1, "new2")
+        Frm.DGrid.CurrentCell = New DataGridCell(1, 1)
+        ClickMenu(Frm.MnuCommand, "行削除")
+        Frm.DGrid.CurrentCell = New DataGridCell(0, 1)
+        ClickMenu(Frm.MnuCommand, "ﾃﾞｰﾀ更新")
+        Assert.That(Messages, Has.Member("[Stock]ﾃｰﾌﾞﾙを更新しました。"))
+        Assert.That(Stored, [Is].EqualTo({"1|A|10", "2|new1|", "3|new2|"}))
+        Assert.That(Grid(Frm), [Is].EqualTo({"1|A|10", "2|new1|", "3|new2|"}))
+
+        Type(Frm, 0, 1, "tab")
+        Answer(DialogResult.Yes)
+        Frm.TabCtl.SelectedIndex = 0
+        Application.DoEvents()
+        Assert.That(Messages, Has.Member("変更ﾃﾞｰﾀを保存しますか?"))
+        Assert.That(Stored(0), [Is].EqualTo("1|tab|10"))
+    End Sub
+
+    <Test> Public Sub NumericFieldsTakeOnlyNumbers()
+        Dim Frm As FrmMain = OnDataTab("1,a,10")
+        Type(Frm, 0, 4, "abc")
+        Assert.That(Messages, Has.Member("数値を入力してください。"))
+        Assert.That(Grid(Frm), [Is].EqualTo({"1|a|10"}))
+
+        Type(Frm, 0, 4, "１，２３４．５")
+        Assert.That(Grid(Frm), [Is].EqualTo({"1|a|1234.5"}))
+        ClickMenu(Frm.MnuCommand, "ﾃﾞｰﾀ更新")
+        Assert.That(Stored, [Is].EqualTo({"1|a|1234.5"}))
+    End Sub
+
+    <Test> Public Sub SearchFiltersTheGridAndKeepsTheRecordCount()
+        Dim Frm As FrmMain = OnDataTab("1,apple,10", "2,grape,20", "3,lemon,30")
+        Frm.CmbItm.SelectedIndex = 1
+        CDat.SetFindInput("Stock", Frm.CmbInp, 1)
+        Assert.That(Frm.CmbInp.Items.Cast(Of String), [Is].EqualTo({"apple", "grape", "lemon"}))
+
+        Frm.CmbFnc.Text = "Like"
+        Frm.TxtEdit.Text = "pe"
+        Frm.BtnWhere.PerformClick()
+        Assert.That(Grid(Frm), [Is].EqualTo({"2|grape|20"}))
+
+        Frm.CmbItm.SelectedIndex = 4
+        Frm.CmbFnc.Text = ">="
+        Frm.TxtEdit.Text = "20"
+        Frm.BtnWhere.PerformClick()
+        Assert.That(Grid(Frm), [Is].EqualTo({"2|grape|20", "3|lemon|30"}))
+
+        Type(Frm, 0, 1, "pending")
+        Answer(DialogResult.No)
+        Frm.CmbFnc.Text = "="
+        Frm.TxtEdit.Text = "10"
+        Frm.BtnWhere.PerformClick()
+        Assert.That(Messages, Has.Member("変更ﾃﾞｰﾀを保存しますか?"))
+        Assert.That(Grid(Frm), [Is].EqualTo({"1|apple|10"}))
+        Assert.That(Stored()(1), [Is].EqualTo("2|grape|20"))
+
+        g_iRecordNum = 2
+        Frm.CmbFnc.Text = "All"
+        Frm.BtnWhere.PerformClick()
+        Assert.That(Grid(Frm), [Is].EqualTo({"1|apple|10", "2|grape|20"}))
+    End Sub
+
+    <Test> Public Sub HeaderClicksSortUpThenDownKeepingTheRow()
+        Dim Frm As FrmMain = OnDataTab("1,b,10", "2,c,20", "3,a,30")
+        Frm.DGrid.CurrentCell = New DataGridCell(0, 1)
+        Dim Cell As Rectangle = Frm.DGrid.GetCellBounds(0, 1)
+        Dim Click As New MouseEventArgs(MouseButtons.Left, 1, Cell.X + 5, Cell.Y - 5, 0)
+        For Each stOrder As String In {"3|a|30,1|b|10,2|c|20", "2|c|20,1|b|10,3|a|30"}
+            CallPrivate(Frm, "DGrid_MouseDown", Frm.DGrid, Click)
+            CallPrivate(Frm, "DGrid_MouseUp", Frm.DGrid, Click)
+            Assert.That(String.Join(",", Grid(Frm)), [Is].EqualTo(stOrder))
+            Assert.That(Frm.DGrid(Frm.DGrid.CurrentCell.RowNumber, 0), [Is].EqualTo(1))
+        Next
+    End Sub
+
+    <Test> Public Sub ColumnWidthsAreStoredOnLeavingTheTab()
+        Dim Frm As FrmMain = OnDataTab()
+        Frm.DGrid.TableStyles(0).GridColumnStyles(2).Width = 80
+        Frm.TabCtl.SelectedIndex = 1
+        Application.DoEvents()
+        Assert.That(CDat.GetTableInfo("Stock").stFieldWidth, [Is].EqualTo("50,80,50,50"))
+        Frm.TabCtl.SelectedIndex = 2
+        Application.DoEvents()
+        Assert.That(Frm.DGrid.TableStyles(0).GridColumnStyles(2).Width, [Is].EqualTo(80))
+    End Sub
+
+    <Test> Public Sub ToolbarEditsTheFocusedBox()
+        Dim Frm As FrmMain = OnDataTab("1,a,10")
+        Dim stToday As String = Format(DateTime.Now, "yyyy/MM/dd")
+        Frm.DGrid.CurrentCell = New DataGridCell(0, 1)
+        Frm.TxtWide.Focus()
+        Application.DoEvents()
+        Frm.TxtWide.SelectionStart = 1
+        CallPrivate(Frm, "ToolBar_ButtonClick", Frm.ToolBar, New ToolBarButtonClickEventArgs(Frm.Today))
+        Assert.That(Frm.TxtWide.Text, [Is].EqualTo("a" & stToday))
+        Frm.TxtWide.Select(0, 1)
+        CallPrivate(Frm, "ToolBar_ButtonClick", Frm.ToolBar, New ToolBarButtonClickEventArgs(Frm.Cut))
+        Frm.TxtWide.Select(Frm.TxtWide.Text.Length, 0)
+        CallPrivate(Frm, "ToolBar_ButtonClick", Frm.ToolBar, New ToolBarButtonClickEventArgs(Frm.Paste))
+        Assert.That(Frm.TxtWide.Text, [Is].EqualTo(stToday & "a"))
+        Frm.TxtWide.Select(0, 10)
+        CallPrivate(Frm, "ToolBar_ButtonClick", Frm.ToolBar, New ToolBarButtonClickEventArgs(Frm.Del))
+        Assert.That(Frm.TxtWide.Text, [Is].EqualTo("a"))
+
+        Frm.TxtEdit.Focus()
+        Application.DoEvents()
+        Frm.TxtEdit.Text = "x"
+        Frm.TxtEdit.Select(0, 1)
+        CallPrivate(Frm, "ToolBar_ButtonClick", Frm.ToolBar, New ToolBarButtonClickEventArgs(Frm.Copy))
+        Frm.TxtEdit.Select(1, 0)
+        CallPrivate(Frm, "ToolBar_ButtonClick", Frm.ToolBar, New ToolBarButtonClickEventArgs(Frm.Paste))
+        Assert.That(Frm.TxtEdit.Text, [Is].EqualTo("xx"))
+    End Sub
+End Class
