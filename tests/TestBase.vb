@@ -25,8 +25,9 @@ Public MustInherit Class TestBase
         m_Ticker.Start()
     End Sub
 
-    <TearDown> Public Sub StopAnswering()
+    <TearDown> Public Sub CleanUp()
         m_Ticker.Stop()
+        Directory.Delete(Environment.GetEnvironmentVariable("HOME"), True)
         For Each Frm As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
             If TypeOf Frm Is FrmMain Then CType(Frm, FrmMain).Timer.Enabled = False
             Frm.Hide()
