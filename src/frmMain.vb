@@ -1044,6 +1044,8 @@ Partial Public Class FrmMain
         Dim OnLstVie As ListViewItem
 
         LstViwTable.Clear()
+        ' Clearing the list drops its selection; Mono raises no SelectedIndexChanged for that.
+        LstViwTable_SelectedIndexChanged(Me, EventArgs.Empty)
         LstViwTable.View = View.LargeIcon
 
         Strings = CDat.GetTableNames

@@ -42,6 +42,8 @@ Public Class TableTests
         Answer(DialogResult.OK, "Goods")
         ClickMenu(Frm.CtxMenu, "ﾃｰﾌﾞﾙ名変更")
         Assert.That(CDat.GetTableNames, [Is].EquivalentTo({"Goods", "Other"}))
+        Assert.That(Frm.Text, [Is].EqualTo("EzDB - 未選択"))
+        Assert.That(Frm.TabCtl.TabPages.Count, [Is].EqualTo(1))
         Assert.That(Frm.LstViwTable.Items.Cast(Of ListViewItem).Select(Function(Itm) Itm.Text), Has.Member("Goods"))
     End Sub
 
