@@ -71,12 +71,12 @@ Partial Public Class FrmMain
     End Sub
 
     ''' <summary>
-    ''' The timer is stopped first so Timer_Tick cannot touch the grid during teardown.
+    ''' The timer is stopped first so Timer_Tick cannot touch the grid during teardown. No DoEvents
+    ''' here: under Mono it would take the quit message that ends Application.Run.
     ''' </summary>
     Private Sub FrmMain_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
         Timer.Enabled = False
         CDat = Nothing
-        System.Windows.Forms.Application.DoEvents()
         System.Windows.Forms.Application.Exit()
     End Sub
 
