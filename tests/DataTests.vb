@@ -1,10 +1,8 @@
 Public Class DataTests
     Inherits TestBase
 
-    ' The program on the data tab of table Stock (three text fields and the numeric Price), whose
-    ' rows are given as "ID,ﾌｨｰﾙﾄﾞ1,Price".
-    Private Function OnDataTab(ByVal ParamArray stRows() As String) As FrmMain
-        Dim Frm As FrmMain = StartMain()
+    ' Table Stock (three text fields and the numeric Price) with rows given as "ID,ﾌｨｰﾙﾄﾞ1,Price".
+    Private Shared Sub MakeStock(ByVal ParamArray stRows() As String)
         CDat.CreateTable("Stock")
         CDat.CreateField("Stock", "Price", ClsData.FIELDTYPE.NUMERIC_TYPE)
         Dim Inf As ClsData.TTableInfo = CDat.GetTableInfo("Stock")
@@ -13,10 +11,12 @@ Public Class DataTests
             Dim stVal() As String = stRow.Split(","c)
             Rows("INSERT INTO " & Inf.stTableEntity & "(ID," & stFld(0) & "," & stFld(3) & ") VALUES(" & stVal(0) & ",'" & stVal(1) & "'," & stVal(2) & ")")
         Next
-        CallPrivate(Frm, "CreateTableListView")
-        SelectItem(Frm.LstViwTable, "Stock")
-        Frm.TabCtl.SelectedIndex = 2
-        Application.DoEvents()
+    End Sub
+
+    Private Function OnDataTab(ByVal ParamArray stRows() As String) As FrmMain
+        Dim Frm As FrmMain = StartMain()
+        MakeStock(stRows)
+        OpenStock(Frm, 2)
         Return Frm
     End Function
 
@@ -38,29 +38,18 @@ Public Class DataTests
     End Sub
 
     <Test> Public Sub DataTabShowsTheRowsByIdWithStoredWidths()
-        StartMain()
-        CDat.CreateTable("Stock")
+        Dim Frm As FrmMain = StartMain()
+        MakeStock("3,c,30", "1,a,10", "2,b,20")
         Dim Inf As ClsData.TTableInfo = CDat.GetTableInfo("Stock")
-        Inf.stFieldWidth = "70,40,30"
+        Inf.stFieldWidth = "70,40,30,20"
         CDat.SetTableInfo(Inf)
-        Dim Frm As FrmMain = OnDataTabOf(Inf, "3,c", "1,a", "2,b")
-        Assert.That(CType(Frm.DGrid.DataSource, DataTable).DefaultView.Cast(Of DataRowView).Select(Function(Row) Row(0) & Row(1)), [Is].EqualTo({"1a", "2b", "3c"}))
+        OpenStock(Frm, 2)
+        Assert.That(Grid(Frm), [Is].EqualTo({"1|a|10", "2|b|20", "3|c|30"}))
         Dim Cols As GridColumnStylesCollection = Frm.DGrid.TableStyles(0).GridColumnStyles
-        Assert.That({Cols(1).Width, Cols(2).Width, Cols(3).Width}, [Is].EqualTo({70, 40, 30}))
+        Assert.That({Cols(1).Width, Cols(2).Width, Cols(3).Width, Cols(4).Width}, [Is].EqualTo({70, 40, 30, 20}))
         Assert.That(Frm.TxtWide.Top, [Is].GreaterThanOrEqualTo(Frm.DGrid.Bottom))
         Assert.That(Frm.TxtWide.Bottom, [Is].LessThanOrEqualTo(Frm.TabData.ClientSize.Height))
     End Sub
-
-    Private Function OnDataTabOf(ByVal Inf As ClsData.TTableInfo, ByVal ParamArray stRows() As String) As FrmMain
-        For Each stRow As String In stRows
-            Rows("INSERT INTO " & Inf.stTableEntity & "(ID," & Inf.stFieldEntity.Split(","c)(0) & ") VALUES(" & stRow.Split(","c)(0) & ",'" & stRow.Split(","c)(1) & "')")
-        Next
-        Dim Frm As FrmMain = StartMain()
-        SelectItem(Frm.LstViwTable, "Stock")
-        Frm.TabCtl.SelectedIndex = 2
-        Application.DoEvents()
-        Return Frm
-    End Function
 
     <Test> Public Sub EditedRowsAreSavedWithNewIds()
         Dim Frm As FrmMain = OnDataTab("1,a,10", "5,b,20")

@@ -9,10 +9,7 @@ Public Class FieldTests
         For i As Integer = 0 To stValues.GetUpperBound(0)
             Rows("INSERT INTO " & Inf.stTableEntity & "(ID," & Inf.stFieldEntity.Split(","c)(0) & ") VALUES(" & (i + 1) & ",'" & stValues(i) & "')")
         Next
-        CallPrivate(Frm, "CreateTableListView")
-        SelectItem(Frm.LstViwTable, "Stock")
-        Frm.TabCtl.SelectedIndex = 1
-        Application.DoEvents()
+        OpenStock(Frm, 1)
         Return Frm
     End Function
 

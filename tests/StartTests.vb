@@ -73,10 +73,7 @@ Public Class StartTests
     <Test> Public Sub ExitOffersToSavePendingRowsThenEnds()
         Dim Frm As FrmMain = StartMain()
         CDat.CreateTable("Stock")
-        CallPrivate(Frm, "CreateTableListView")
-        SelectItem(Frm.LstViwTable, "Stock")
-        Frm.TabCtl.SelectedIndex = 2
-        Application.DoEvents()
+        OpenStock(Frm, 2)
         ClickMenu(Frm.MnuCommand, "行作成")
         Dim stEntity As String = CDat.GetTableInfo("Stock").stTableEntity
         Answer(DialogResult.Yes)

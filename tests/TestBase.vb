@@ -105,6 +105,14 @@ Public MustInherit Class TestBase
         Return Nothing
     End Function
 
+    ''' <summary>Lists the tables again, selects Stock and opens a tab, as a user does.</summary>
+    Protected Shared Sub OpenStock(ByVal Frm As FrmMain, ByVal iTab As Integer)
+        CallPrivate(Frm, "CreateTableListView")
+        SelectItem(Frm.LstViwTable, "Stock")
+        Frm.TabCtl.SelectedIndex = iTab
+        Application.DoEvents()
+    End Sub
+
     Protected Shared Sub SelectItem(ByVal Lst As ListView, ByVal stText As String)
         For Each Itm As ListViewItem In Lst.Items
             If Itm.Text = stText Then
