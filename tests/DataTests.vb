@@ -99,7 +99,13 @@ Public Class DataTests
 
         Frm.CmbItm.SelectedIndex = 4
         Frm.CmbFnc.Text = ">="
-        Frm.TxtEdit.Text = "20"
+        Frm.TxtEdit.Text = "abc"
+        Dim Check As New System.ComponentModel.CancelEventArgs
+        CallPrivate(Frm, "TxtEdit_Validating", Frm.TxtEdit, Check)
+        Assert.That(Check.Cancel And Messages.Contains("数値を入力してください。"))
+        Frm.TxtEdit.Text = "２０"
+        CallPrivate(Frm, "TxtEdit_Validating", Frm.TxtEdit, New System.ComponentModel.CancelEventArgs)
+        Assert.That(Frm.TxtEdit.Text, [Is].EqualTo("20"))
         Frm.BtnWhere.PerformClick()
         Assert.That(Grid(Frm), [Is].EqualTo({"2|grape|20", "3|lemon|30"}))
 
