@@ -246,9 +246,9 @@ Public Class ClsData
         If IsNothing(m_DatTbl) = True Then
             GetModifieRecCount = 0
         Else
-            ' This counts on the shared DefaultView of m_DatTbl, whose filter is left at
-            ' CurrentRows afterwards.
-            GetModifieRecCount = GetModifieRecCount(m_DatTbl.DefaultView)
+            ' This counts on a view of its own: Mono's grid fails for good when the view that it
+            ' shows, scrolled down, is filtered by row state.
+            GetModifieRecCount = GetModifieRecCount(New DataView(m_DatTbl))
         End If
     End Function
 
@@ -281,6 +281,10 @@ Public Class ClsData
         Dim CsceCon As New SqlServerCe.SqlCeConnection(stCon)
         Dim CsceCmd As New SqlServerCe.SqlCeCommand
 
+        ' The rows are read through a view of their own, in the grid's order, for the reason given
+        ' in GetModifieRecCount. It is disposed on the way out: its sort would outlive the columns
+        ' that GetDataTable replaces.
+        DataView = New DataView(DataView.Table, "", DataView.Sort, DataViewRowState.CurrentRows)
 
         '--------------------------------------
         '   プログレスバーセットアップ
@@ -298,6 +302,7 @@ Public Class ClsData
         If PrgBar.Maximum = 0 Then
             ' With nothing to write, no connection is opened, the bar stays hidden and no message
             ' is shown.
+            DataView.Dispose()
             Exit Sub
         End If
 
@@ -455,6 +460,7 @@ Public Class ClsData
         '   プログレスバー初期化
         '--------------------------------------
         PrgBar.Value = PrgBar.Minimum
+        DataView.Dispose()
 
     End Sub
 

@@ -736,9 +736,7 @@ Partial Public Class FrmMain
     ''' moves.
     ''' </summary>
     Private Sub DGrid_CurrentCellChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DGrid.CurrentCellChanged
-        ' Mono's grid also moves the current cell while ClsData filters the view by row state; that
-        ' move is not a cell the user picked.
-        If DGrid.Enabled = False Or m_DataView.RowStateFilter <> DataViewRowState.CurrentRows Then
+        If DGrid.Enabled = False Then
             Exit Sub
         End If
 
@@ -788,6 +786,8 @@ Partial Public Class FrmMain
                 Else
                     m_DataView.Sort = stSortKey
                 End If
+                ' Mono's grid does not draw its rows again when the view is sorted.
+                DGrid.Invalidate()
 
                 'ｶﾚﾝﾄｾﾙ置き換え
                 For i = 0 To CType(DGrid.DataSource, DataTable).Rows.Count - 1
@@ -1172,6 +1172,9 @@ Partial Public Class FrmMain
         stSql = stSql + " ORDER BY ID"
 
         DGrid.Visible = False
+        ' GetDataTable refills the same table each time; Mono's grid keeps the scroll position and
+        ' rows of a source that it already shows, so it lets the table go first.
+        DGrid.DataSource = Nothing
 
         ' The grid table is named after the display name. SetGridColWidth and the resize handler
         ' look up styles and table info by that name.
@@ -1201,6 +1204,11 @@ Partial Public Class FrmMain
 
         m_DataView = dt.DefaultView
         DGrid.DataSource = dt
+        ' Nor does the grid show those boxes: one left on it covers another row's cell once the view
+        ' changes.
+        For i = 0 To dt.Columns.Count - 1
+            DGrid.Controls.Remove(myCol(i).TextBox)
+        Next
 
         DGrid.Visible = True
         Cursor.Current = Cursors.Default

@@ -124,6 +124,54 @@ Public Class DataTests
         Assert.That(Grid(Frm), [Is].EqualTo({"1|apple|10", "2|grape|20"}))
     End Sub
 
+    ' Every box that the grid shows over its cells holds the value of the cell under it.
+    Private Shared Sub AssertNoStaleBoxes(ByVal Frm As FrmMain)
+        Application.DoEvents()
+        For Each Box As Control In Frm.DGrid.Controls
+            If TypeOf Box Is TextBox AndAlso Box.Visible Then
+                Dim Hit As DataGrid.HitTestInfo = Frm.DGrid.HitTest(Box.Left + 1, Box.Top + 1)
+                Assert.That(Hit.Type = DataGrid.HitTestType.Cell AndAlso Box.Text = Frm.DGrid(Hit.Row, Hit.Column).ToString, "box """ & Box.Text & """")
+            End If
+        Next
+    End Sub
+
+    ' Mono's grid shows the table that DataFetch refills; a save or a tab change while it is scrolled
+    ' must leave it showing, and picking, the rows that it holds.
+    <Test> Public Sub GridCellsShowTheirOwnRowsAfterSearchSortScrollAndTabChange()
+        Dim Frm As FrmMain = OnDataTab(Enumerable.Range(1, 20).Select(Function(i) i & ",x" & i & "," & i).ToArray)
+        Frm.DGrid.CurrentCell = New DataGridCell(0, 1)
+        Frm.CmbItm.SelectedIndex = 1
+        Frm.CmbFnc.Text = "Like"
+        Frm.TxtEdit.Text = "2"
+        Frm.BtnWhere.PerformClick()
+        AssertNoStaleBoxes(Frm)
+        Frm.TxtEdit.Text = ""
+        Frm.BtnWhere.PerformClick()
+        AssertNoStaleBoxes(Frm)
+
+        Dim Repainted As Rectangle
+        AddHandler Frm.DGrid.Invalidated, Sub(s, e) Repainted = Rectangle.Union(Repainted, e.InvalidRect)
+        Dim Cell As Rectangle = Frm.DGrid.GetCellBounds(0, 4)
+        Dim Click As New MouseEventArgs(MouseButtons.Left, 1, Cell.X + 5, Cell.Y - 5, 0)
+        CallPrivate(Frm, "DGrid_MouseDown", Frm.DGrid, Click)
+        CallPrivate(Frm, "DGrid_MouseUp", Frm.DGrid, Click)
+        Assert.That(Repainted.Contains(Frm.DGrid.GetCellBounds(0, 1)), "sorted rows drawn")
+        AssertNoStaleBoxes(Frm)
+
+        CallPrivate(Frm.DGrid, "GridVScrolled", Frm.DGrid, New ScrollEventArgs(ScrollEventType.ThumbPosition, 15))
+        AssertNoStaleBoxes(Frm)
+        Type(Frm, 17, 1, "low")
+        Answer(DialogResult.Yes)
+        Frm.TabCtl.SelectedIndex = 1
+        Application.DoEvents()
+        Frm.TabCtl.SelectedIndex = 2
+        AssertNoStaleBoxes(Frm)
+        Assert.That(Frm.DGrid.ClientRectangle.Contains(Frm.DGrid.GetCellBounds(0, 1)), "first row shown again")
+        Assert.That(Stored, Has.Member("18|low|18"))
+        Frm.DGrid.CurrentCell = New DataGridCell(1, 1)
+        Assert.That(Frm.TxtWide.Text, [Is].EqualTo("x2"))
+    End Sub
+
     <Test> Public Sub HeaderClicksSortUpThenDownKeepingTheRow()
         Dim Frm As FrmMain = OnDataTab("1,b,10", "2,c,20", "3,a,30")
         Frm.DGrid.CurrentCell = New DataGridCell(0, 1)
