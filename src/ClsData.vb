@@ -759,8 +759,9 @@ Public Class ClsData
         '----------------------------------------
         If stFieldTypeArray(iIdxFld) = eFieldType Then                                '//同じなら
             ' The stored digit compares numerically with the enum, so "0" equals STRING_TYPE. With
-            ' no type change only the display name is rewritten and no data moves.
-            TTblInf.stFieldDisp = TTblInf.stFieldDisp.Replace(stFieldOldDisp, stFieldNewDisp)
+            ' no type change only the display name is rewritten, at its own index, and no data moves.
+            stFieldDispArray(iIdxFld) = stFieldNewDisp
+            TTblInf.stFieldDisp = String.Join(",", stFieldDispArray)
             SetTableInfo(TTblInf)
             Return True
         End If
@@ -913,7 +914,8 @@ Public Class ClsData
             ' The type entry is rewritten by position and stored as its digit. Widths are kept as
             ' they were.
             TTblInf.stFieldType = String.Join(",", stFieldTypeArray)
-            TTblInf.stFieldDisp = TTblInf.stFieldDisp.Replace(stFieldOldDisp, stFieldNewDisp)
+            stFieldDispArray(iIdxFld) = stFieldNewDisp
+            TTblInf.stFieldDisp = String.Join(",", stFieldDispArray)
             TTblInf.stFieldEntity = TTblInf.stFieldEntity.Replace(stFieldOldEntity, stFieldNewEntity)
 
         Catch

@@ -58,15 +58,18 @@ Public Class FieldTests
 
     <Test> Public Sub ChangeFieldRenamesAndConvertsItsValues()
         Dim Frm As FrmMain = OnFieldTab("１，２３４", "", "7")
+        AnswerDesign("ﾌｨｰﾙﾄﾞ10", False)
+        ClickMenu(Frm.MnuCommand, "ﾌｨｰﾙﾄﾞ作成")
+        ' Each old name stands inside others (ﾌｨｰﾙﾄﾞ1 in ﾌｨｰﾙﾄﾞ10, ﾌｨｰﾙﾄﾞ in all): only its own entry changes.
         SelectItem(Frm.LstViwField, "ﾌｨｰﾙﾄﾞ1")
-        AnswerDesign("Qty", False)
+        AnswerDesign("ﾌｨｰﾙﾄﾞ", False)
         ClickMenu(Frm.CtxMenu, "ﾌｨｰﾙﾄﾞ変更")
-        Assert.That(FieldList(Frm)(0), [Is].EqualTo("Qty:文字"))
+        Assert.That(FieldList(Frm), [Is].EqualTo({"ﾌｨｰﾙﾄﾞ:文字", "ﾌｨｰﾙﾄﾞ2:文字", "ﾌｨｰﾙﾄﾞ3:文字", "ﾌｨｰﾙﾄﾞ10:文字"}))
 
-        SelectItem(Frm.LstViwField, "Qty")
+        SelectItem(Frm.LstViwField, "ﾌｨｰﾙﾄﾞ")
         AnswerDesign("Qty", True)
         ClickMenu(Frm.CtxMenu, "ﾌｨｰﾙﾄﾞ変更")
-        Assert.That(FieldList(Frm)(0), [Is].EqualTo("Qty:数値"))
+        Assert.That(FieldList(Frm), [Is].EqualTo({"Qty:数値", "ﾌｨｰﾙﾄﾞ2:文字", "ﾌｨｰﾙﾄﾞ3:文字", "ﾌｨｰﾙﾄﾞ10:文字"}))
         Dim Inf As ClsData.TTableInfo = CDat.GetTableInfo("Stock")
         Assert.That(Rows("SELECT ID," & Inf.stFieldEntity.Split(","c)(0) & " FROM " & Inf.stTableEntity & " ORDER BY ID"), [Is].EqualTo({"1|1234", "2|", "3|7"}))
 
@@ -74,7 +77,7 @@ Public Class FieldTests
         AnswerDesign("Qty", False)
         ClickMenu(Frm.CtxMenu, "ﾌｨｰﾙﾄﾞ変更")
         Inf = CDat.GetTableInfo("Stock")
-        Assert.That(Inf.stFieldType, [Is].EqualTo("0,0,0"))
+        Assert.That(Inf.stFieldType, [Is].EqualTo("0,0,0,0"))
         Assert.That(Rows("SELECT " & Inf.stFieldEntity.Split(","c)(0) & " FROM " & Inf.stTableEntity & " ORDER BY ID"), [Is].EqualTo({"1234", "", "7"}))
     End Sub
 
