@@ -90,6 +90,12 @@ Public Class FrmSetting
             '　データベース保存場所をレジストリに保存    　'
             '-------------------------------------'
             stPath = Me.SaveDlg.FileName.Substring(0, Me.SaveDlg.FileName.LastIndexOfAny("\/".ToCharArray) + 1)
+            ' The move below comes after the registry is written and cannot replace a file, so a
+            ' folder that already holds a database (this one too) is refused here.
+            If File.Exists(stPath & "EzDB.sdf") Then
+                MessageBox.Show("[" & stPath & "EzDB.sdf]は既に存在します。")
+                Exit Sub
+            End If
             cReg = New CRegistry
             With cReg
                 '---------------------'

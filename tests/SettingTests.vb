@@ -33,6 +33,19 @@ Public Class SettingTests
         Dim Frm As FrmMain = StartMain()
         Assert.That(g_stDbPath, [Is].EqualTo(stDir & "/EzDB.sdf"))
         Assert.That(Frm.LstViwTable.Items(0).Text, [Is].EqualTo("Stock"))
+
+        ' A folder that holds a database already is refused: the folder setting and the data stay.
+        Dim stOther As String = Path.Combine(Environment.GetEnvironmentVariable("HOME"), "other")
+        Directory.CreateDirectory(stOther)
+        File.WriteAllText(Path.Combine(stOther, "EzDB.sdf"), "")
+        ' The dialog's own question whether to overwrite is not a form that the answers reach.
+        Setting.SaveDlg.OverwritePrompt = False
+        Answer(DialogResult.OK, Path.Combine(stOther, "EzDB.sdf"))
+        CallPrivate(Setting, "BtnSdfPlace_Click", Setting, EventArgs.Empty)
+        Assert.That(Messages, Has.Member("[" & stOther & "/EzDB.sdf]は既に存在します。"))
+        Frm = StartMain()
+        Assert.That(g_stDbPath, [Is].EqualTo(stDir & "/EzDB.sdf"))
+        Assert.That(Frm.LstViwTable.Items(0).Text, [Is].EqualTo("Stock"))
     End Sub
 
     <Test> Public Sub CompactKeepsTheData()
