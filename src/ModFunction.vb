@@ -93,7 +93,7 @@ Module ModFunction
 
         ' Rnd gives a Single below 1; Substring(3) drops its first three characters, so 0.7055475
         ' becomes 055475. The length of that tail varies.
-        UniqueID = Format(Now, "yyyyMMddhhmmss") + Rnd.ToString.Substring(3)
+        UniqueID = Format(Now, "yyyyMMddHHmmss") + Rnd.ToString.Substring(3)
 
     End Function
 
