@@ -331,11 +331,12 @@ Partial Public Class FrmMain
                     stFieldDisp = m_tTblInf.stFieldDisp.Split(",")
                     stFieldEntity = m_tTblInf.stFieldEntity.Split(",")
                     ' Builds one "entity as display" pair per field; the two lists must have the
-                    ' same count. For example, entities F1,F2 with display names Name,Age give
-                    ' "SELECT F1 as Name,F2 as Age FROM T ORDER BY ID".
+                    ' same count. The display name is quoted, as it may hold spaces or brackets. For
+                    ' example, entities F1,F2 with display names Name,Unit price give
+                    ' "SELECT F1 as "Name",F2 as "Unit price" FROM T ORDER BY ID".
                     For iPos = 0 To stFieldEntity.GetUpperBound(0)
-                        stSql = stSql & "," & stFieldEntity(iPos) & " as " & _
-                                    stFieldDisp(iPos)
+                        stSql = stSql & "," & stFieldEntity(iPos) & " as """ & _
+                                    stFieldDisp(iPos).Replace("""", """""") & """"
                     Next
                     ' Mid(..., 2) drops the leading comma added by the first pass of the loop.
                     stSql = "SELECT " & Mid(stSql, 2)

@@ -90,18 +90,22 @@ Public Class TableTests
     End Sub
 
     <Test> Public Sub ExportWritesTheTableAsUtf16Csv()
-        StartMain()
+        Dim Frm As FrmMain = StartMain()
         CDat.CreateTable("Stock")
         Dim Inf As ClsData.TTableInfo = CDat.GetTableInfo("Stock")
-        Dim stFld() As String = Inf.stFieldEntity.Split(","c)
+        Inf.stFieldDisp = "ﾌｨｰﾙﾄﾞ1,Unit price,ﾌｨｰﾙﾄﾞ3"
+        CDat.SetTableInfo(Inf)
         Rows("INSERT INTO " & Inf.stTableEntity & " VALUES(2,'b','x,y',NULL)")
         Rows("INSERT INTO " & Inf.stTableEntity & " VALUES(1,'a','',NULL)")
         Dim stFile As String = Path.Combine(Environment.GetEnvironmentVariable("HOME"), "Stock.csv")
 
-        ' The query that the export menu builds: each entity field as its display name, by ID.
-        Call New ClsCsvIO(CDat.stCon, ",").ExportToCsv("SELECT " & stFld(0) & " as ﾌｨｰﾙﾄﾞ1," & stFld(1) & " as ﾌｨｰﾙﾄﾞ2," & stFld(2) & " as ﾌｨｰﾙﾄﾞ3 FROM " & Inf.stTableEntity & " ORDER BY ID", stFile)
+        ' Behind the licence the export menu is off once a table exists: its code is called directly.
+        CallPrivate(Frm, "CreateTableListView")
+        SelectItem(Frm.LstViwTable, "Stock")
+        Answer(DialogResult.OK, stFile)
+        CallPrivate(Frm, "MunTable_Click", New MenuItem("ｴｸｽﾎﾟｰﾄ"), EventArgs.Empty)
         Assert.That(Messages, Has.Member("[Stock]ﾌｧｲﾙを作成しました。"))
-        Assert.That(File.ReadAllLines(stFile, Encoding.Unicode), [Is].EqualTo({"""ﾌｨｰﾙﾄﾞ1"",""ﾌｨｰﾙﾄﾞ2"",""ﾌｨｰﾙﾄﾞ3""", """a"","""",""""", """b"",""x,y"","""""}))
+        Assert.That(File.ReadAllLines(stFile, Encoding.Unicode), [Is].EqualTo({"""ﾌｨｰﾙﾄﾞ1"",""Unit price"",""ﾌｨｰﾙﾄﾞ3""", """a"","""",""""", """b"",""x,y"","""""}))
         Assert.That(File.ReadAllBytes(stFile).Take(2), [Is].EqualTo({&HFF, &HFE}))
     End Sub
 End Class
