@@ -210,20 +210,20 @@ Public Class ClsCsvIO
 		rdrCsv = cmdCsv.ExecuteReader()
 
 		' The header line is written before any row, so an empty result still gives a file with
-		' column names. GetName(0) needs at least one column.
-		stContents = """" & rdrCsv.GetName(0) & """"
+		' column names. GetName(0) needs at least one column. A quote inside a value is doubled.
+		stContents = """" & rdrCsv.GetName(0).Replace("""", """""") & """"
 
 		For i = 1 To rdrCsv.FieldCount - 1
-			stContents = stContents & m_stDelimiter & """" & rdrCsv.GetName(i) & """"
+			stContents = stContents & m_stDelimiter & """" & rdrCsv.GetName(i).Replace("""", """""") & """"
 		Next
 
 		srCsvOut.WriteLine(stContents)
 
 		While rdrCsv.Read
-			stContents = CStr("""" & rdrCsv(0) & """")
+			stContents = CStr("""" & (rdrCsv(0) & "").Replace("""", """""") & """")
 
 			For i = 1 To rdrCsv.FieldCount - 1
-				stContents = CStr(stContents & m_stDelimiter & """" & rdrCsv(i) & """")
+				stContents = CStr(stContents & m_stDelimiter & """" & (rdrCsv(i) & "").Replace("""", """""") & """")
 			Next
 
 			srCsvOut.WriteLine(stContents)
