@@ -484,13 +484,20 @@ Partial Public Class FrmMain
 
         Select Case MnuItm.Text
             Case "行作成"
+                ' A sorted view puts the new row among the others and moves them down, so the
+                ' pending edit is written first and no cell is left for DataEntry to write back.
+                If DataEntry() = False Then Exit Sub
+                ClearInput()
                 dt = DGrid.DataSource
                 DataRow = dt.NewRow
                 dt.Rows.Add(DataRow)
 
-                ' The new row is last in the default view. Column 1 is the first data column
-                ' because column 0 is ID.
+                ' The new row is last in the default view unless it is sorted. Column 1 is the first
+                ' data column because column 0 is ID.
                 Dim Idx As Integer = CType(DGrid.DataSource, DataTable).DefaultView.Count - 1
+                Do While m_DataView(Idx).Row IsNot DataRow
+                    Idx -= 1
+                Loop
                 DGrid.CurrentCell = New DataGridCell(Idx, 1)
                 DGrid.Select(Idx)
             Case "行削除"

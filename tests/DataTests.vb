@@ -183,6 +183,16 @@ Public Class DataTests
             Assert.That(String.Join(",", Grid(Frm)), [Is].EqualTo(stOrder))
             Assert.That(Frm.DGrid(Frm.DGrid.CurrentCell.RowNumber, 0), [Is].EqualTo(1))
         Next
+
+        ' Sorted up again from another row, a new row stands first: typing goes into it, and no
+        ' other row changes.
+        Frm.DGrid.CurrentCell = New DataGridCell(0, 1)
+        CallPrivate(Frm, "DGrid_MouseDown", Frm.DGrid, Click)
+        CallPrivate(Frm, "DGrid_MouseUp", Frm.DGrid, Click)
+        ClickMenu(Frm.MnuCommand, "行作成")
+        Frm.TxtWide.Text = "new"
+        CallPrivate(Frm, "TxtWide_KeyPress", Frm.TxtWide, New KeyPressEventArgs(ChrW(13)))
+        Assert.That(Grid(Frm), [Is].EquivalentTo({"|new|", "3|a|30", "1|b|10", "2|c|20"}))
     End Sub
 
     <Test> Public Sub ColumnWidthsAreStoredOnLeavingTheTab()
