@@ -103,7 +103,7 @@ Module ModFunction
     Public Function NarrowNumeric(ByVal stValue As String) As String
 
         ' Only full-width characters are mapped. Plus, comma, yen and dollar signs are removed, so
-        ' １，２３４．５ gives 1234.5.
+        ' １，２３４．５ gives 1234.5. The half-width comma goes too: IsNumeric takes 1,000, SQL does not.
         If stValue.Length <> 0 Then
             stValue = stValue.Replace("０", "0")
             stValue = stValue.Replace("１", "1")
@@ -120,6 +120,7 @@ Module ModFunction
             stValue = stValue.Replace("＋", "")
             stValue = stValue.Replace("、", "")
             stValue = stValue.Replace("，", "")
+            stValue = stValue.Replace(",", "")
             stValue = stValue.Replace("￥", "")
             stValue = stValue.Replace("＄", "")
         Else

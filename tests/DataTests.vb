@@ -122,6 +122,13 @@ Public Class DataTests
         Frm.CmbFnc.Text = "All"
         Frm.BtnWhere.PerformClick()
         Assert.That(Grid(Frm), [Is].EqualTo({"1|apple|10", "2|grape|20"}))
+
+        ' IsNumeric takes a half-width thousands comma, which the SQL value must not keep.
+        Frm.CmbFnc.Text = ">="
+        Frm.TxtEdit.Text = "1,000"
+        CallPrivate(Frm, "TxtEdit_Validating", Frm.TxtEdit, New System.ComponentModel.CancelEventArgs)
+        Frm.BtnWhere.PerformClick()
+        Assert.That(Grid(Frm), [Is].Empty)
     End Sub
 
     ' Every box that the grid shows over its cells holds the value of the cell under it.
