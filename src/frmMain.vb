@@ -7,10 +7,10 @@ Partial Public Class FrmMain
     Public Sub New()
         MyBase.New()
 
-        ' This runs before CDat is created so the globals it fills are already set. The form is
-        ' still built when the read fails.
+        ' This runs before CDat is created so the globals it fills are already set. A failed read
+        ' ends the program here: Application.Exit does nothing before the message loop runs.
         If GetRegData() = False Then
-            Application.Exit()
+            End
         End If
         CDat = New ClsData
 
