@@ -1132,10 +1132,11 @@ Public Class ClsData
                             ByRef CmbBx As ComboBox,
                             ByVal Index As Integer)
         ' This keeps the last column filled across calls. It starts at 0, so a first call with
-        ' Index 0 returns without filling the list.
+        ' Index 0 returns without filling the list. A list emptied since (another table, or the
+        ' blank item) is filled again.
         Static iSavIndex As Integer
 
-        If iSavIndex = Index Then
+        If iSavIndex = Index And CmbBx.Items.Count <> 0 Then
             Exit Sub
         End If
 
