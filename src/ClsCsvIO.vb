@@ -11,8 +11,8 @@ Public Class ClsCsvIO
 	'Private Fields
 	Private m_stConnection As String		'コネクション文字列
 	''' <summary>
-	''' Used by the plain split of import lines, where only its first character counts, and as the
-	''' separator between exported fields.
+	''' Splits import lines, where only its first character counts, and separates exported
+	''' fields.
 	''' </summary>
 	Private m_stDelimiter As String 		'デリミタ
 
@@ -151,6 +151,7 @@ Public Class ClsCsvIO
 
 		stTable = CreateTable(stTableName, stHeader, iIniColWidth)
 		If IsNothing(stTable) Then
+			srCsvIn.Close()
 			PrgBar.Visible = False
 			PrgBar.Value = PrgBar.Minimum
 			Exit Sub
@@ -255,7 +256,7 @@ Public Class ClsCsvIO
 		Dim stWrk As String
 
 		' A line without a quote is split on the delimiter as is. A line with a quote is
-		' rescanned: a quote toggles the quoted state and is dropped, and only a comma outside
+		' rescanned: a quote toggles the quoted state and is dropped, and only a delimiter outside
 		' quotes ends a field. "a,b",c gives a,b and c.
 		stValue = stValue.Trim()
 		stConv = stValue.Split(CChar(m_stDelimiter))
@@ -271,7 +272,7 @@ Public Class ClsCsvIO
 				Select Case stVal
 				Case """"
 					bDelemiter = Not bDelemiter
-				Case ","
+				Case CStr(CChar(m_stDelimiter))
 					If bDelemiter Then
 						stConv(iCurrentCol) = stConv(iCurrentCol) & stVal
 					Else
