@@ -375,12 +375,13 @@ Partial Public Class FrmMain
 
                 If fDesign.ShowDialog = DialogResult.OK Then
                     fNewName = fDesign.TxtInput.Text
-                    If fNewName.Length = 0 Then Exit Sub
+                    If fNewName.Length = 0 Then fDesign.Dispose() : Exit Sub
                     fNewName = fNewName.Trim
 
                     For i = 0 To LstViwField.Items.Count - 1
                         If fNewName = LstViwField.Items(i).Text Then
                             MessageBox.Show("ﾌｨｰﾙﾄﾞ名[" & fNewName & "]は既に登録されています。", "ﾌｨｰﾙﾄﾞ作成")
+                            fDesign.Dispose()
                             Exit Sub
                         End If
                     Next
@@ -437,7 +438,7 @@ Partial Public Class FrmMain
 
                 If fDesign2.ShowDialog = DialogResult.OK Then
                     fNewName = fDesign2.TxtInput.Text
-                    If fNewName.Length = 0 Then Exit Sub
+                    If fNewName.Length = 0 Then fDesign2.Dispose() : Exit Sub
                     fNewName = fNewName.Trim
 
                     For i = 0 To LstViwField.Items.Count - 1
@@ -446,6 +447,7 @@ Partial Public Class FrmMain
                         If i <> LstView.Index Then
                             If fNewName = LstViwField.Items(i).Text Then
                                 MessageBox.Show("ﾌｨｰﾙﾄﾞ名[" & fNewName & "]は既に登録されています。", "ﾌｨｰﾙﾄﾞ変更")
+                                fDesign2.Dispose()
                                 Exit Sub
                             End If
                         End If
@@ -465,6 +467,7 @@ Partial Public Class FrmMain
                     ' When ChangeField fails, neither the table info nor the field list is
                     ' refreshed.
                     If bRst = False Then
+                        fDesign2.Dispose()
                         Exit Sub
                     End If
 
@@ -1241,6 +1244,7 @@ Partial Public Class FrmMain
         Dim grayPen As Pen = New Pen(Color.DarkGray)
         graphic.DrawRectangle(grayPen, rect)
         graphic.DrawRectangle(grayPen, rect.X + 1, rect.Y + 1, rect.Width - 2, rect.Height - 2)
+        grayPen.Dispose()
         graphic.Dispose()
     End Sub
 
