@@ -11,8 +11,8 @@ Public Class ClsCsvIO
 	'Private Fields
 	Private m_stConnection As String		'コネクション文字列
 	''' <summary>
-	''' Splits import lines, where only its first character counts, and separates exported
-	''' fields.
+	''' Used by both splits of import lines, where only its first character counts, and as the
+	''' separator between exported fields.
 	''' </summary>
 	Private m_stDelimiter As String 		'デリミタ
 
