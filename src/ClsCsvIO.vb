@@ -44,8 +44,8 @@ Public Class ClsCsvIO
 		Dim stFldName As String
 		Dim stFldNames As String
 		Dim stColDefines As String
+		Dim stTypes As String
 		Dim stWidths As String
-		Dim stDispNames As String
 		Dim cmdSql As SqlCeCommand
 		Dim cnnCsv As SqlCeConnection
 		Dim rdrCsv As SqlCeDataReader
@@ -68,9 +68,9 @@ Public Class ClsCsvIO
 			stFldNames = stFldNames & "," & "fld" & stFldName
 			' Every column is nvarchar(255), which is why the import cuts values to 255
 			' characters.
-			stColDefines = stColDefines & "," + "fld" & stFldName + " nvarchar(" & CStr(255) & ")"
-			stWidths = stWidths & "," & CStr(0)
-			stDispNames = stDispNames & "," & CStr(iIniColWidth)
+			stColDefines = stColDefines & "," + "fld" & stFldName + " nvarchar(" & CStr(cMaxLength) & ")"
+			stTypes = stTypes & "," & CStr(ClsData.FIELDTYPE.STRING_TYPE)
+			stWidths = stWidths & "," & CStr(iIniColWidth)
 		Next
 
 		cnnCsv = New SqlCeConnection(m_stConnection)
@@ -97,7 +97,7 @@ Public Class ClsCsvIO
 			' No column list is given, so the values must follow the column order of mstテーブル.
 			cmdSql.CommandText = "INSERT INTO mstテーブル " _
 				& "VALUES('" & stTable & "',@TableName,'" & Mid(stFldNames, 2) & "'," _
-				& "@FieldDisp,'" & Mid(stWidths, 2) & "','" & Mid(stDispNames, 2) & "',NULL)"
+				& "@FieldDisp,'" & Mid(stTypes, 2) & "','" & Mid(stWidths, 2) & "',NULL)"
 			cmdSql.ExecuteNonQuery()
 			cmdSql.Parameters.Clear()
 
@@ -172,7 +172,7 @@ Public Class ClsCsvIO
 			stInsert = "INSERT INTO " & stTable & " VALUES(" & PrgBar.Value
 			For i = 0 To stHeader.GetUpperBound(0)
 				stInsert = stInsert & ",@p" & CStr(i)
-				cmdCsv.Parameters.AddWithValue("@p" & CStr(i), Left(stHeader(i), 255))
+				cmdCsv.Parameters.AddWithValue("@p" & CStr(i), Left(stHeader(i), cMaxLength))
 			Next
 			cmdCsv.CommandText = stInsert + ")"
 			cmdCsv.ExecuteNonQuery()
@@ -221,10 +221,10 @@ Public Class ClsCsvIO
 		srCsvOut.WriteLine(stContents)
 
 		While rdrCsv.Read
-			stContents = CStr("""" & (rdrCsv(0) & "").Replace("""", """""") & """")
+			stContents = """" & (rdrCsv(0) & "").Replace("""", """""") & """"
 
 			For i = 1 To rdrCsv.FieldCount - 1
-				stContents = CStr(stContents & m_stDelimiter & """" & (rdrCsv(i) & "").Replace("""", """""") & """")
+				stContents = stContents & m_stDelimiter & """" & (rdrCsv(i) & "").Replace("""", """""") & """"
 			Next
 
 			srCsvOut.WriteLine(stContents)
@@ -249,11 +249,9 @@ Public Class ClsCsvIO
 	Private Function GetCsvConv(ByVal stValue As String) As String()
 		Dim i As Integer
 		Dim stVal As String
-		Dim stConvTmp() As String
 		Dim stConv() As String
-		Dim bDelemiter As Boolean
+		Dim bQuoted As Boolean
 		Dim iCurrentCol As Integer
-		Dim stWrk As String
 
 		' A line without a quote is split on the delimiter as is. A line with a quote is
 		' rescanned: a quote toggles the quoted state and is dropped, and only a delimiter outside
@@ -263,7 +261,7 @@ Public Class ClsCsvIO
 
 		If stValue.IndexOf("""") <> -1 Then
 			iCurrentCol = 0
-			bDelemiter = False
+			bQuoted = False
 			' Sized from the split count. ReDim also empties the array.
 			ReDim stConv(stConv.GetUpperBound(0))
 
@@ -271,9 +269,9 @@ Public Class ClsCsvIO
 				stVal = stValue.Substring(i, 1)
 				Select Case stVal
 				Case """"
-					bDelemiter = Not bDelemiter
+					bQuoted = Not bQuoted
 				Case CStr(CChar(m_stDelimiter))
-					If bDelemiter Then
+					If bQuoted Then
 						stConv(iCurrentCol) = stConv(iCurrentCol) & stVal
 					Else
 						' A field is trimmed when a comma closes it. Empty fields stay Nothing.
