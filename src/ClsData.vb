@@ -53,7 +53,7 @@ Public Class ClsData
         ' This strips an 8-character file name, so g_stDbPath must end in EzDB.sdf or a name of
         ' the same length. "\My Documents\EzDB.sdf" leaves "\My Documents\", and a path shorter
         ' than 8 characters throws.
-        stDirectory = stDB_Path.Substring(0, stDB_Path.Length - Len("EzDB.sdf"))
+        stDirectory = stDB_Path.Substring(0, stDB_Path.Length - Len(cDBName))
         '----------------------------------------------------
         '   重複する名称のデータベースが存在するか？
         '   存在する場合はデータベースを新規で作らない
@@ -592,8 +592,8 @@ Public Class ClsData
         ' display fields, types all "0" (text), widths all 50, and 抽出候補 NULL.
         CsceCmd.CommandText = "INSERT INTO mstテーブル VALUES('" & stTableEntity & "',@TableName" _
                             & ",'" & stFieldEntityArray(0) & "," & stFieldEntityArray(1) & "," & stFieldEntityArray(2) _
-                            & "','ﾌｨｰﾙﾄﾞ1,ﾌｨｰﾙﾄﾞ2,ﾌｨｰﾙﾄﾞ3','" & 0 & "," & 0 & "," & 0 _
-                            & "','" & 50 & "," & 50 & "," & 50 & "',NULL)"
+                            & "','ﾌｨｰﾙﾄﾞ1,ﾌｨｰﾙﾄﾞ2,ﾌｨｰﾙﾄﾞ3','" & FIELDTYPE.STRING_TYPE & "," & FIELDTYPE.STRING_TYPE & "," & FIELDTYPE.STRING_TYPE _
+                            & "','" & cIniColWidth & "," & cIniColWidth & "," & cIniColWidth & "',NULL)"
         CsceCmd.Parameters.Add(New SqlServerCe.SqlCeParameter("@TableName", stTableName & ""))
 
         CsceCmd.ExecuteNonQuery()                                                         ' 実行する
@@ -602,8 +602,8 @@ Public Class ClsData
         ' ID has no identity, so new IDs come from GetNewID. The nvarchar(255) lengths are
         ' separate from the width 50 stored in the master row.
         CsceCmd.CommandText = "CREATE TABLE " & stTableEntity & "(ID int PRIMARY KEY," & stFieldEntityArray(0) _
-                            & " nvarchar(" & 255 & ")," & stFieldEntityArray(1) & " nvarchar(" & 255 & ")," _
-                            & stFieldEntityArray(2) & " nvarchar(" & 255 & "))"
+                            & " nvarchar(" & cMaxLength & ")," & stFieldEntityArray(1) & " nvarchar(" & cMaxLength & ")," _
+                            & stFieldEntityArray(2) & " nvarchar(" & cMaxLength & "))"
 
         CsceCmd.ExecuteNonQuery()                                                         ' 実行する
         CsceCon.Close()                                                                   ' 閉じる
@@ -671,7 +671,7 @@ Public Class ClsData
                                     & " ADD " & stFieldEntity & " money"
             Else
                 CsceCmd.CommandText = "ALTER TABLE " & TTblInf.stTableEntity _
-                                    & " ADD " & stFieldEntity & " nvarchar(" & 255 & ")"
+                                    & " ADD " & stFieldEntity & " nvarchar(" & cMaxLength & ")"
 
 
             End If
@@ -693,7 +693,7 @@ Public Class ClsData
                             & ",フィールド型='" & TTblInf.stFieldType _
                             & "," & eFieldType & "" _
                             & "',フィールド幅='" & TTblInf.stFieldWidth _
-                            & "," & 50 _
+                            & "," & cIniColWidth _
                             & "' WHERE 実体テーブル='" & TTblInf.stTableEntity _
                             & "'"
         ' The new field is appended at the end of every list, so the parallel lists stay aligned.
@@ -870,7 +870,7 @@ Public Class ClsData
                 '   テキスト型の実体フィールドを作成
                 '////////////////////////////////////////////////////////
                 CsceCmd.CommandText = "ALTER TABLE " & TTblInf.stTableEntity _
-                                    & " ADD " & stFieldNewEntity & " nvarchar(" & 255 & ")"
+                                    & " ADD " & stFieldNewEntity & " nvarchar(" & cMaxLength & ")"
                 CsceCmd.ExecuteNonQuery()
 
                 '////////////////////////////////////////////////////////
