@@ -32,7 +32,7 @@ Public Class FrmSetting
             '---------------------'
             '　レジストリオープン　'
             '---------------------'
-            iRet = .RegCreateKeyEx(&H80000000, "{139349C6-5CF7-4519-A0A7-1821AFB85F94}", Nothing, 0, &H2003F, 0, iHandle)
+            iRet = .RegCreateKeyEx(CRegistry.HKEY.HKEY_CLASSES_ROOT, CRegistry.cApp_GUID, Nothing, 0, CRegistry.ACCESS.KEY_ALL_ACCESS, 0, iHandle)
             ' Each failed step shows its own message and leaves the handler, so the later steps
             ' never run.
             If iRet <> 0 Then
@@ -44,7 +44,7 @@ Public Class FrmSetting
             '-------------------------------------'
             '　パスワードをレジストリに保存   　'
             '-------------------------------------'
-            iRet = .RegSetValueEx("{14237EB1-DA2B-413F-BD5E-DBD006F7CFD2}", CRegistry.REGTYPE.REG_SZ, Me.TxtPasswd.Text)
+            iRet = .RegSetValueEx(CRegistry.cPas_GUID, CRegistry.REGTYPE.REG_SZ, Me.TxtPasswd.Text)
             If iRet <> 0 Then
                 MessageBox.Show("ﾚｼﾞｽﾄﾘ保存ｴﾗｰ", "ｴﾗｰ", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                 cReg = Nothing
@@ -81,7 +81,7 @@ Public Class FrmSetting
         Me.SaveDlg.Filter = "EzDBﾌｧｲﾙ|EzDB.sdf"
         ' The filter and file name fix the name to EzDB.sdf; only the folder the user picks is
         ' used below.
-        Me.SaveDlg.FileName = "EzDB.sdf"
+        Me.SaveDlg.FileName = cDBName
 
         If Me.SaveDlg.ShowDialog() = DialogResult.OK Then
             Application.DoEvents()
@@ -92,8 +92,8 @@ Public Class FrmSetting
             stPath = Me.SaveDlg.FileName.Substring(0, Me.SaveDlg.FileName.LastIndexOfAny("\/".ToCharArray) + 1)
             ' The move below comes after the registry is written and cannot replace a file, so a
             ' folder that already holds a database (this one too) is refused here.
-            If File.Exists(stPath & "EzDB.sdf") Then
-                MessageBox.Show("[" & stPath & "EzDB.sdf]は既に存在します。")
+            If File.Exists(stPath & cDBName) Then
+                MessageBox.Show("[" & stPath & cDBName & "]は既に存在します。")
                 Exit Sub
             End If
             cReg = New CRegistry
@@ -101,7 +101,7 @@ Public Class FrmSetting
                 '---------------------'
                 '　レジストリオープン　'
                 '---------------------'
-                iRet = .RegCreateKeyEx(&H80000000, "{139349C6-5CF7-4519-A0A7-1821AFB85F94}", Nothing, 0, &H2003F, 0, iHandle)
+                iRet = .RegCreateKeyEx(CRegistry.HKEY.HKEY_CLASSES_ROOT, CRegistry.cApp_GUID, Nothing, 0, CRegistry.ACCESS.KEY_ALL_ACCESS, 0, iHandle)
                 If iRet <> 0 Then
                     MessageBox.Show("ﾚｼﾞｽﾄﾘｵｰﾌﾟﾝｴﾗｰ", "ｴﾗｰ", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                     cReg = Nothing
@@ -110,7 +110,7 @@ Public Class FrmSetting
                 '-------------------------------------'
                 '　データベース保存場所をレジストリに保存   　'
                 '-------------------------------------'
-                iRet = .RegSetValueEx("{EE71AB83-6559-4502-A4D5-7B959BF9C9F7}", CRegistry.REGTYPE.REG_SZ, stPath)
+                iRet = .RegSetValueEx(CRegistry.cSdf_GUID, CRegistry.REGTYPE.REG_SZ, stPath)
                 If iRet <> 0 Then
                     MessageBox.Show("ﾚｼﾞｽﾄﾘ保存ｴﾗｰ", "ｴﾗｰ", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                     cReg = Nothing
@@ -132,8 +132,8 @@ Public Class FrmSetting
                 ' Reached only after all three registry steps succeed, so the registry already
                 ' holds the new folder. CDat is dropped before the move and rebuilt only after
                 ' g_stDbPath points at the moved file.
-                File.Move(g_stDbPath, stPath & "EzDB.sdf")
-                g_stDbPath = stPath & "EzDB.sdf"
+                File.Move(g_stDbPath, stPath & cDBName)
+                g_stDbPath = stPath & cDBName
                 Me.TxtSdfPlace.Text = g_stDbPath
 
                 CDat = New ClsData
@@ -156,7 +156,7 @@ Public Class FrmSetting
             '---------------------'
             '　レジストリオープン　'
             '---------------------'
-            iRet = .RegCreateKeyEx(&H80000000, "{139349C6-5CF7-4519-A0A7-1821AFB85F94}", Nothing, 0, &H2003F, 0, iHandle)
+            iRet = .RegCreateKeyEx(CRegistry.HKEY.HKEY_CLASSES_ROOT, CRegistry.cApp_GUID, Nothing, 0, CRegistry.ACCESS.KEY_ALL_ACCESS, 0, iHandle)
             If iRet <> 0 Then
                 MessageBox.Show("ﾚｼﾞｽﾄﾘｵｰﾌﾟﾝｴﾗｰ", "ｴﾗｰ", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                 cReg = Nothing
@@ -165,7 +165,7 @@ Public Class FrmSetting
             '-------------------------------------'
             '　抽出レコード件数をレジストリに保存　　'
             '-------------------------------------'
-            iRet = .RegSetValueEx("{84EF5878-3D8E-4bd6-9837-C7CCE7FA9C24}", CRegistry.REGTYPE.REG_SZ, Me.CmbRecNum.Text)
+            iRet = .RegSetValueEx(CRegistry.cRec_GUID, CRegistry.REGTYPE.REG_SZ, Me.CmbRecNum.Text)
             If iRet <> 0 Then
                 MessageBox.Show("ﾚｼﾞｽﾄﾘ保存ｴﾗｰ", "ｴﾗｰ", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                 cReg = Nothing
