@@ -238,7 +238,7 @@ Partial Public Class FrmMain
         Dim LstView As ListViewItem = LstViwTable.FocusedItem
         Dim i As Integer
         Dim fNewName As String
-        Dim CIO, CIO2 As ClsCsvIO
+        Dim CIO As ClsCsvIO
         Dim iPos As Integer
         Dim stFieldDisp(), stFieldEntity() As String
         Dim stSql As String
@@ -313,8 +313,8 @@ Partial Public Class FrmMain
                 If OpenDlg.ShowDialog = DialogResult.OK Then
                     Cursor.Current = Cursors.WaitCursor
                     ProgBar.Parent = LstViwTable.Parent
-                    CIO = New ClsCsvIO(CDat.stCon, ",")
-                    CIO.ImportFromCsv(ProgBar, OpenDlg.FileName, 50)
+                    CIO = New ClsCsvIO(CDat.stCon, cDelimiter)
+                    CIO.ImportFromCsv(ProgBar, OpenDlg.FileName, cIniColWidth)
 
                     Cursor.Current = Cursors.Default
                 Else
@@ -344,8 +344,8 @@ Partial Public Class FrmMain
                     stSql = stSql + " ORDER BY ID"
 
 
-                    CIO2 = New ClsCsvIO(CDat.stCon, ",")
-                    CIO2.ExportToCsv(stSql, SaveDlg.FileName)
+                    CIO = New ClsCsvIO(CDat.stCon, cDelimiter)
+                    CIO.ExportToCsv(stSql, SaveDlg.FileName)
                     Cursor.Current = Cursors.Default
                 Else
                     Exit Sub
@@ -365,7 +365,6 @@ Partial Public Class FrmMain
         Dim FieldType As EzDB.ClsData.FIELDTYPE
         Dim fNewName As String
         Dim bRst As Boolean
-        Dim fDesign2 As FrmDesign
 
         Select Case MnuItm.Text
             Case "ﾌｨｰﾙﾄﾞ作成"
@@ -426,19 +425,19 @@ Partial Public Class FrmMain
                     MessageBox.Show("ﾌｨｰﾙﾄﾞ名を選択してください。", "ﾌｨｰﾙﾄﾞ変更")
                     Exit Sub
                 End If
-                fDesign2 = New FrmDesign
+                fDesign = New FrmDesign
 
-                fDesign2.Text = MnuItm.Text
-                fDesign2.TxtInput.Text = LstView.Text
+                fDesign.Text = MnuItm.Text
+                fDesign.TxtInput.Text = LstView.Text
                 ' The dialog starts with its own default type, and only a numeric field switches
                 ' the radio buttons.
                 If LstView.SubItems(1).Text = "数値" Then
-                    fDesign2.RdoNumeric.Checked = True
+                    fDesign.RdoNumeric.Checked = True
                 End If
 
-                If fDesign2.ShowDialog = DialogResult.OK Then
-                    fNewName = fDesign2.TxtInput.Text
-                    If fNewName.Length = 0 Then fDesign2.Dispose() : Exit Sub
+                If fDesign.ShowDialog = DialogResult.OK Then
+                    fNewName = fDesign.TxtInput.Text
+                    If fNewName.Length = 0 Then fDesign.Dispose() : Exit Sub
                     fNewName = fNewName.Trim
 
                     For i = 0 To LstViwField.Items.Count - 1
@@ -447,13 +446,13 @@ Partial Public Class FrmMain
                         If i <> LstView.Index Then
                             If fNewName = LstViwField.Items(i).Text Then
                                 MessageBox.Show("ﾌｨｰﾙﾄﾞ名[" & fNewName & "]は既に登録されています。", "ﾌｨｰﾙﾄﾞ変更")
-                                fDesign2.Dispose()
+                                fDesign.Dispose()
                                 Exit Sub
                             End If
                         End If
                     Next
 
-                    If fDesign2.RdoString.Checked = True Then
+                    If fDesign.RdoString.Checked = True Then
                         FieldType = ClsData.FIELDTYPE.STRING_TYPE
                     Else
                         FieldType = ClsData.FIELDTYPE.NUMERIC_TYPE
@@ -467,13 +466,13 @@ Partial Public Class FrmMain
                     ' When ChangeField fails, neither the table info nor the field list is
                     ' refreshed.
                     If bRst = False Then
-                        fDesign2.Dispose()
+                        fDesign.Dispose()
                         Exit Sub
                     End If
 
                     m_tTblInf = CDat.GetTableInfo(m_stSelectTable)
                 End If
-                fDesign2.Dispose()
+                fDesign.Dispose()
         End Select
 
         CreateFieldListView()
@@ -534,7 +533,7 @@ Partial Public Class FrmMain
                 TabCtl.Controls.Remove(TabField)
                 TabCtl.Controls.Remove(TabData)
             End If
-            m_tTblInf = CType(Nothing, ClsData.TTableInfo)
+            m_tTblInf = Nothing
         Else
             m_stSelectTable = LstViwTable.FocusedItem.Text
             Me.Text = "EzDB - " & m_stSelectTable
@@ -564,8 +563,7 @@ Partial Public Class FrmMain
             Exit Sub
         End If
 
-        Dim OneLstVieItm As New ListViewItem
-        OneLstVieItm = LstViwField.FocusedItem
+        Dim OneLstVieItm As ListViewItem = LstViwField.FocusedItem
         LstViwField.Items.Remove(LstViwField.FocusedItem)
         LstViwField.Items.Insert(Idx - 1, OneLstVieItm)
         LstViwField.Items.Item(Idx - 1).Focused = True
@@ -615,8 +613,7 @@ Partial Public Class FrmMain
             Exit Sub
         End If
 
-        Dim OneLstVieItm As New ListViewItem
-        OneLstVieItm = LstViwField.FocusedItem
+        Dim OneLstVieItm As ListViewItem = LstViwField.FocusedItem
         LstViwField.Items.Remove(LstViwField.FocusedItem)
         LstViwField.Items.Insert(Idx + 1, OneLstVieItm)
         LstViwField.Items.Item(Idx + 1).Focused = True
@@ -787,7 +784,7 @@ Partial Public Class FrmMain
                 Dim CurCell As DataGridCell = DGrid.CurrentCell
                 ' The ID of the current row is read before sorting and used afterwards to find the
                 ' same row again.
-                Dim iIdx As Integer = CInt(CStr(DGrid(CurCell.RowNumber, 0)))
+                Dim iIdx As Integer = CInt(DGrid(CurCell.RowNumber, 0))
                 Dim dt As System.Data.DataTable = CType(DGrid.DataSource, DataTable)
                 stSortKey = dt.Columns(dHit.Column).ColumnName
                 ClearInput()
@@ -1430,11 +1427,11 @@ Partial Public Class FrmMain
         Dim dwType As Integer
         Dim stWrkKey As String
 
-        iRet = cplReg.RegCreateKeyEx(&H80000000, _
-                                    "{139349C6-5CF7-4519-A0A7-1821AFB85F94}", _
+        iRet = cplReg.RegCreateKeyEx(CRegistry.HKEY.HKEY_CLASSES_ROOT, _
+                                    CRegistry.cApp_GUID, _
                                     Nothing, _
                                     0, _
-                                    131135, _
+                                    CRegistry.ACCESS.KEY_ALL_ACCESS, _
                                     0, _
                                     phkResult)
 
@@ -1444,8 +1441,8 @@ Partial Public Class FrmMain
             Return False
         End If
 
-        dwType = 1  '文字列
-        iRet = cplReg.RegQueryValueEx("{14237EB1-DA2B-413F-BD5E-DBD006F7CFD2}", dwType, stWrkKey)
+        dwType = CRegistry.REGTYPE.REG_SZ
+        iRet = cplReg.RegQueryValueEx(CRegistry.cPas_GUID, dwType, stWrkKey)
         If iRet <> 0 Then
             MessageBox.Show("ﾚｼﾞｽﾄﾘ取得ｴﾗｰ", "ｴﾗｰ", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
             cplReg = Nothing
@@ -1459,7 +1456,6 @@ Partial Public Class FrmMain
             Return False
         End If
         GetPasswdValue = stWrkKey
-        Exit Function
 
     End Function
 
