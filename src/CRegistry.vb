@@ -61,7 +61,7 @@ Public Class CRegistry
 
     '=============================================================================================================================================================================================================
     Public Function RegCloseKey() As Integer
-        If IsNothing(m_hResultKey) Then Return -1 : Exit Function
+        If IsNothing(m_hResultKey) Then Return -1
 
         ' Passing the Integer handle selects the native declaration, not this overload. The handle
         ' is cleared afterwards so it is not reused after closing.
@@ -72,7 +72,7 @@ Public Class CRegistry
     '=============================================================================================================================================================================================================
     Private Declare Function RegQueryValueEx Lib "Coredll" Alias "RegQueryValueExW" (ByVal hKey As Integer, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpValueName As String, ByVal lpReserved As Integer, ByRef lpType As Integer, ByRef lpData As Byte, ByRef lpcbData As Integer) As Integer
     Public Function RegQueryValueEx(ByVal lpValueName As String, ByRef lpType As Integer, ByRef lpData As String) As Integer
-        If IsNothing(m_hResultKey) Then Return -1 : Exit Function
+        If IsNothing(m_hResultKey) Then Return -1
 
         Dim byValue(0) As Byte
         ' A zero length on the first call makes the API report the required size in bytes instead
@@ -83,7 +83,7 @@ Public Class CRegistry
         RegQueryValueEx = RegQueryValueEx(m_hResultKey, lpValueName, 0, lpType, byValue(0), m_iBuffLength)
 
         ' A reported size of zero returns 0 and leaves lpData unchanged.
-        If (m_iBuffLength = 0) Then Return 0 : Exit Function
+        If (m_iBuffLength = 0) Then Return 0
 
         ' A nonzero result here means the one-byte buffer was too small. The second call then uses
         ' a buffer of exactly the reported size.
@@ -93,7 +93,7 @@ Public Class CRegistry
             ' second call is to get the actual value
             RegQueryValueEx = RegQueryValueEx(m_hResultKey, lpValueName, 0, lpType, byValue(0), m_iBuffLength)
 
-            If (RegQueryValueEx <> 0) Then Return RegQueryValueEx : Exit Function
+            If (RegQueryValueEx <> 0) Then Return RegQueryValueEx
         End If
 
         Dim EncodedText As Encoding
@@ -108,7 +108,7 @@ Public Class CRegistry
     '=============================================================================================================================================================================================================
     Private Declare Function RegSetValueEx Lib "Coredll" Alias "RegSetValueExW" (ByVal hKey As Integer, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpValueName As String, ByVal Reserved As Integer, ByVal dwType As Integer, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpData As String, ByVal cbData As Integer) As Integer
     Public Function RegSetValueEx(ByVal lpValueName As String, ByVal dwType As Integer, ByVal lpData As String) As Integer
-        If IsNothing(m_hResultKey) Then Return -1 : Exit Function
+        If IsNothing(m_hResultKey) Then Return -1
 
         Dim EncodedText As Encoding
         EncodedText = New UnicodeEncoding(False, False)
@@ -120,7 +120,7 @@ Public Class CRegistry
     '=============================================================================================================================================================================================================
     Private Declare Function RegDeleteKey Lib "Coredll" Alias "RegDeleteKeyW" (ByVal hKey As Integer, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpSubKey As String) As Integer
     Public Function RegDeleteKey(ByVal lpSubKey As String) As Integer
-        If IsNothing(m_hResultKey) Then Return -1 : Exit Function
+        If IsNothing(m_hResultKey) Then Return -1
 
         ' Deletes a subkey under the open key, not the open key itself.
         RegDeleteKey = RegDeleteKey(m_hResultKey, lpSubKey)

@@ -124,8 +124,7 @@ Module ModFunction
             stValue = stValue.Replace("￥", "")
             stValue = stValue.Replace("＄", "")
         Else
-            ' Empty input returns "0", the Integer 0 converted to a string.
-            stValue = 0
+            stValue = "0"
         End If
 
         NarrowNumeric = stValue
