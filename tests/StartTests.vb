@@ -21,7 +21,7 @@ Public Class StartTests
     <Test> Public Sub StoredRecordCountAndFolderAreUsed()
         Dim stDir As String = Path.Combine(Environment.GetEnvironmentVariable("HOME"), "データ") & "/"
         Dim cReg As New CRegistry
-        cReg.RegCreateKeyEx(&H80000000, CRegistry.cApp_GUID, Nothing, 0, &H2003F, 0, 0)
+        cReg.RegCreateKeyEx(CRegistry.HKEY.HKEY_CLASSES_ROOT, CRegistry.cApp_GUID, Nothing, 0, CRegistry.ACCESS.KEY_ALL_ACCESS, 0, 0)
         cReg.RegSetValueEx(CRegistry.cRec_GUID, CRegistry.REGTYPE.REG_SZ, "300")
         cReg.RegSetValueEx(CRegistry.cSdf_GUID, CRegistry.REGTYPE.REG_SZ, stDir)
         cReg.RegCloseKey()
