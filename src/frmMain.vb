@@ -782,9 +782,9 @@ Partial Public Class FrmMain
             dHit = SenderGrid.HitTest(e.X, e.Y)
             If dHit.Type = DataGrid.HitTestType.ColumnHeader Then
                 Dim CurCell As DataGridCell = DGrid.CurrentCell
-                ' The ID of the current row is read before sorting and used afterwards to find the
-                ' same row again.
-                Dim iIdx As Integer = CInt(DGrid(CurCell.RowNumber, 0))
+                ' The current row is taken before sorting and found again afterwards. A new row
+                ' has no ID yet, so the row itself is kept, not its ID.
+                Dim CurRow As DataRow = m_DataView(CurCell.RowNumber).Row
                 Dim dt As System.Data.DataTable = CType(DGrid.DataSource, DataTable)
                 stSortKey = dt.Columns(dHit.Column).ColumnName
                 ClearInput()
@@ -799,7 +799,7 @@ Partial Public Class FrmMain
 
                 'ｶﾚﾝﾄｾﾙ置き換え
                 For i = 0 To CType(DGrid.DataSource, DataTable).Rows.Count - 1
-                    If DGrid(i, 0) = iIdx Then
+                    If m_DataView(i).Row Is CurRow Then
                         Me.DGrid.CurrentCell = New DataGridCell(i, CurCell.ColumnNumber)
                         Exit For
                     End If

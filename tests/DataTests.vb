@@ -200,6 +200,14 @@ Public Class DataTests
         Frm.TxtWide.Text = "new"
         CallPrivate(Frm, "TxtWide_KeyPress", Frm.TxtWide, New KeyPressEventArgs(ChrW(13)))
         Assert.That(Grid(Frm), [Is].EquivalentTo({"|new|", "3|a|30", "1|b|10", "2|c|20"}))
+        ' Sorted again beside the new row, which has no ID yet, then from it: the cursor stays on
+        ' its row each time.
+        For Each stItem As String In {"a", "new"}
+            Frm.DGrid.CurrentCell = New DataGridCell(Array.FindIndex(Grid(Frm), Function(stRow) stRow.Split("|"c)(1) = stItem), 1)
+            CallPrivate(Frm, "DGrid_MouseDown", Frm.DGrid, Click)
+            CallPrivate(Frm, "DGrid_MouseUp", Frm.DGrid, Click)
+            Assert.That(Frm.DGrid(Frm.DGrid.CurrentCell.RowNumber, 1), [Is].EqualTo(stItem))
+        Next
     End Sub
 
     <Test> Public Sub ColumnWidthsAreStoredOnLeavingTheTab()
