@@ -1212,6 +1212,10 @@ Partial Public Class FrmMain
 
         m_DataView = dt.DefaultView
         DGrid.DataSource = dt
+        ' Given back a table of the same name, Mono's grid goes on drawing the style that it drew
+        ' before; it takes up the new one only when that is added while it holds the table.
+        DGrid.TableStyles.Clear()
+        DGrid.TableStyles.Add(Tbs)
         ' Nor does the grid show those boxes: one left on it covers another row's cell once the view
         ' changes.
         For i = 0 To dt.Columns.Count - 1

@@ -221,6 +221,20 @@ Public Class DataTests
         Assert.That(Frm.DGrid.TableStyles(0).GridColumnStyles(2).Width, [Is].EqualTo(80))
     End Sub
 
+    ' The grid draws the columns of each fetch: a field moved up on the field tab shows in its new
+    ' place, and a width set on the style that SetGridColWidth reads is the width drawn.
+    <Test> Public Sub DataTabDrawsTheFieldsInTheirNewOrder()
+        Dim Frm As FrmMain = OnDataTab("1,a,10")
+        Frm.TabCtl.SelectedIndex = 1
+        SelectItem(Frm.LstViwField, "Price")
+        Frm.BtnUp.PerformClick()
+        Frm.TabCtl.SelectedIndex = 2
+        Application.DoEvents()
+        Assert.That(Frm.DGrid(0, 3), [Is].EqualTo(10))
+        Frm.DGrid.TableStyles(0).GridColumnStyles(1).Width = 80
+        Assert.That(Frm.DGrid.GetCellBounds(0, 1).Width, [Is].EqualTo(80))
+    End Sub
+
     <Test> Public Sub ToolbarEditsTheFocusedBox()
         Dim Frm As FrmMain = OnDataTab("1,a,10")
         Dim stToday As String = Format(DateTime.Now, "yyyy/MM/dd")
