@@ -1213,7 +1213,8 @@ Partial Public Class FrmMain
         m_DataView = dt.DefaultView
         DGrid.DataSource = dt
         ' Given back a table of the same name, Mono's grid goes on drawing the style that it drew
-        ' before; it takes up the new one only when that is added while it holds the table.
+        ' before; it takes up the new one only when that is added while it holds the table. The
+        ' style added above is still needed: bound to a table with no style, the grid makes columns.
         DGrid.TableStyles.Clear()
         DGrid.TableStyles.Add(Tbs)
         ' Nor does the grid show those boxes: one left on it covers another row's cell once the view
